@@ -1,5 +1,5 @@
 Module GlobalVariables
-    Public goLorleVikService As New LorleVik.BasicHttpsBinding_IESInfo
+    Public goESInfoService As New ESInfo.BasicHttpsBinding_IESInfo
 
     Public gsLK As String
     Public gsCompany As String

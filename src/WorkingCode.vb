@@ -161,7 +161,7 @@ Module WorkingCode
         Dim sDay As String
         Dim sMonth As String
         Dim sYear As String
-        sDay = Day(CDate(sDate))
+        sDay = DateAndTime.Day(CDate(sDate))
         sMonth = Month(CDate(sDate))
         sYear = Year(CDate(sDate))
         Return sMonth & "-" & sDay & "-" & sYear
