@@ -91,7 +91,7 @@ Public Class LicensingServiceTests
         StoreServiceKey("1.0.0.0")
         PelviVan.GlobalVariables.gbRenewal = True
         Dim sFile = IO.Path.Combine(NewFolder(), "Setup.msi")
-        Dim shown, description As String
+        Dim shown As String = Nothing, description As String = Nothing
         Dim progress = 0
         Answer(Function(f)
                    If TypeOf f IsNot PelviVan.frmPopUp Then Return False
