@@ -27,6 +27,15 @@ Public Module Dialogs
         Return c.Controls.Cast(Of Control).SelectMany(Function(x) {x}.Concat(Controls(x)))
     End Function
 
+    ''' <summary>A step that hands a message box's text on and closes it with OK.</summary>
+    Public Function ReadMessage(store As Action(Of String)) As Func(Of Form, Boolean)
+        Return Function(f)
+                   If MessageText(f) Is Nothing Then Return False
+                   store(MessageText(f))
+                   Return Click(f, "OK")
+               End Function
+    End Function
+
     ''' <summary>The text of a message box (Mono draws it from a private field).</summary>
     Public Function MessageText(f As Form) As String
         Return f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)?.GetValue(f)

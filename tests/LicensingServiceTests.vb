@@ -13,10 +13,7 @@ Public Class LicensingServiceTests
         If Not InChild(Me, "/CheckNow") Then Return
         StoreServiceKey()
         Dim message As String = Nothing
-        Answer(Function(f)
-                   message = MessageText(f)
-                   Return message IsNot Nothing AndAlso Click(f, "OK")
-               End Function)
+        Answer(ReadMessage(Sub(m) message = m))
 
         PelviVan.WorkingCode.Main()
 
@@ -29,10 +26,7 @@ Public Class LicensingServiceTests
         StoreServiceKey("1.0.0.0")
         PelviVan.GlobalVariables.gbRenewal = True
         Dim message As String = Nothing
-        Answer(Function(f)
-                   message = MessageText(f)
-                   Return message IsNot Nothing AndAlso Click(f, "OK")
-               End Function)
+        Answer(ReadMessage(Sub(m) message = m))
 
         PelviVan.WorkingCode.Main()
 
@@ -99,10 +93,7 @@ Public Class LicensingServiceTests
                    shown = popup.lblText.Text & "|" & popup.lnklblURL.Text & "|" & (popup.picInfo.Visible And popup.btnDownload.Visible)
                    Return Click(f, "Description...")
                End Function,
-               Function(f)
-                   description = MessageText(f)
-                   Return description IsNot Nothing AndAlso Click(f, "OK")
-               End Function,
+               ReadMessage(Sub(m) description = m),
                Function(f) TypeOf f Is PelviVan.frmPopUp AndAlso Click(f, "Download"),
                Function(f) ChooseFile(f, sFile, "Save"),
                Function(f)

@@ -14,10 +14,7 @@ Public Class SiteServerAndLogTests
         Registry.LocalMachine.DeleteSubKeyTree("Software\Ralrato")
         Dim refusal As String = Nothing
         Answer(Function(f) TypeOf f Is PelviVan.frmSiteServer AndAlso Click(f, "OK"),
-               Function(f)
-                   refusal = MessageText(f)
-                   Return refusal IsNot Nothing AndAlso Click(f, "OK")
-               End Function,
+               ReadMessage(Sub(m) refusal = m),
                Function(f)
                    If TypeOf f IsNot PelviVan.frmSiteServer Then Return False
                    CType(f, PelviVan.frmSiteServer).txtSiteServer.Text = "SRV01"
