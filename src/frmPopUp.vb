@@ -48,7 +48,12 @@ Public Class frmPopUp
     Private Sub OnDownloadComplete(ByVal sender As Object, ByVal e As AsyncCompletedEventArgs)
         prgBar.Visible = False
         prgBar.Value = 0
-        lblText.Text = "Download complete."
+        If e.Error IsNot Nothing Then
+            AddLine("Error in Download new version: " & lnklblURL.Text & " error: " & e.Error.Message, 3)
+            lblText.Text = "Download failed: " & e.Error.Message
+        Else
+            lblText.Text = "Download complete."
+        End If
     End Sub
 
     Private Sub btnDescription_Click(sender As Object, e As EventArgs) Handles btnDescription.Click

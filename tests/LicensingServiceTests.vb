@@ -112,6 +112,32 @@ Public Class LicensingServiceTests
     End Sub
 
     <Fact>
+    Public Sub CheckNow_WhenTheDownloadFails_SaysSoInsteadOfComplete()
+        If Not InChild(Me, "/CheckNow") Then Return
+        StoreServiceKey("1.0.0.0")
+        PelviVan.GlobalVariables.gbRenewal = True
+        Dim shown As String = Nothing
+        Answer(Function(f)
+                   If TypeOf f IsNot PelviVan.frmPopUp Then Return False
+                   ' The download's server is unreachable by the time the user clicks Download.
+                   CType(f, PelviVan.frmPopUp).lnklblURL.Text = "http://127.0.0.1:" & FreePort() & "/Setup_2.0.0.0.msi"
+                   Return Click(f, "Download")
+               End Function,
+               Function(f) ChooseFile(f, IO.Path.Combine(NewFolder(), "Setup.msi"), "Save"),
+               Function(f)
+                   If TypeOf f IsNot PelviVan.frmPopUp Then Return False
+                   Dim popup = CType(f, PelviVan.frmPopUp)
+                   If popup.prgBar.Visible OrElse Not popup.lblText.Text.StartsWith("Download ") Then Return False
+                   shown = popup.lblText.Text
+                   Return Click(f, "OK")
+               End Function)
+
+        PelviVan.WorkingCode.Main()
+
+        Assert.StartsWith("Download failed: ", shown)
+    End Sub
+
+    <Fact>
     Public Sub LKExpired_FollowsTheKeyTypeAndItsGracePeriod()
         If Not InChild(Me, "") Then Return
         PelviVan.WorkingCode.GetLogFilePath()
