@@ -46,6 +46,7 @@ Public Class frmPopUp
     End Sub
 
     Private Sub OnDownloadComplete(ByVal sender As Object, ByVal e As AsyncCompletedEventArgs)
+        CType(sender, WebClient).Dispose()
         prgBar.Visible = False
         prgBar.Value = 0
         If e.Error IsNot Nothing Then
@@ -82,8 +83,8 @@ Public Class frmPopUp
             If dialog.ShowDialog = System.Windows.Forms.DialogResult.OK Then
                 sText = dialog.FileName
             Else
-                ' There is no Finally block, so each exit path restores the cursor and the OK
-                ' button itself.
+                ' The Finally block only disposes the dialog, so each exit path restores the cursor
+                ' and the OK button itself.
                 Cursor = Cursors.Default
                 btnOK.Enabled = True
                 AddLine("Download cancelled", 1)
@@ -111,6 +112,8 @@ Public Class frmPopUp
             AddLine("Error in Download new version: " & sURL & " error: " & Ex.Message, 3)
             Cursor = Cursors.Default
             btnOK.Enabled = True
+        Finally
+            dialog.Dispose()
         End Try
     End Sub
 
