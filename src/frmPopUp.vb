@@ -22,8 +22,8 @@ Public Class frmPopUp
             End If
             Me.WindowState = FormWindowState.Normal
             ' StartPosition is Manual, so this puts the form in the bottom-right corner of the
-            ' primary working area; e.g. area width 1920, form width 478 gives X 1442.
-            Me.Location = New Point(Screen.PrimaryScreen.WorkingArea.Width - Me.Width, Screen.PrimaryScreen.WorkingArea.Height - Me.Height)
+            ' primary working area; e.g. area right edge 1920, form width 478 gives X 1442.
+            Me.Location = New Point(Screen.PrimaryScreen.WorkingArea.Right - Me.Width, Screen.PrimaryScreen.WorkingArea.Bottom - Me.Height)
         Catch ex As Exception
             AddLine("Error in Load PopUp: " & ex.Message, 3)
         End Try
