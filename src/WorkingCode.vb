@@ -92,7 +92,8 @@ Module WorkingCode
     ''' <summary>
     ''' GetTempFileName is used only for its directory. The loop walks back from the end to the last
     ''' backslash and removes it and everything after it. For "C:\T\tmp1.tmp" that leaves "C:\T". If
-    ''' there is no backslash, the first character is left.
+    ''' there is no backslash, the first character is left. The empty file that GetTempFileName
+    ''' makes is deleted at once.
     ''' </summary>
     Private Sub FindTempDirectory()
         Dim sTempPath As String
@@ -101,6 +102,7 @@ Module WorkingCode
         Dim lLen, lRemove As Integer
 
         sTempPath = My.Computer.FileSystem.GetTempFileName
+        File.Delete(sTempPath)
 
         lLen = sTempPath.Length
 
