@@ -330,7 +330,9 @@ Module WorkingCode
                 If registryKey2 Is Nothing Then
                     registryKey2 = RegistryKey.OpenRemoteBaseKey(RegistryHive.LocalMachine, gsSiteServerName, RegistryView.Registry32)
                 End If
+                Dim remoteBaseKey As RegistryKey = registryKey2
                 registryKey2 = registryKey2.OpenSubKey("Software\Ralrato\" + msProduct, False)
+                remoteBaseKey.Close()
             Else
                 registryKey2 = Registry.LocalMachine.OpenSubKey("Software\Ralrato\" + msProduct, False)
 
