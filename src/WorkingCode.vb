@@ -322,29 +322,29 @@ Module WorkingCode
         Dim moESVersionInfoOutput As New PelviVan.ESInfo.ES_ReturnInfo()
         AddLine("Getting Version Info", 1)
         Try
-            Dim registryKey2 As RegistryKey
+            Dim oRegKey As RegistryKey
             ' Registry64 is tried first and Registry32 only if that returns Nothing. The product
             ' key must have Version and RingCode values, and these are sent to the service.
             If mbSiteServer = False Then
-                registryKey2 = RegistryKey.OpenRemoteBaseKey(RegistryHive.LocalMachine, gsSiteServerName, RegistryView.Registry64)
-                If registryKey2 Is Nothing Then
-                    registryKey2 = RegistryKey.OpenRemoteBaseKey(RegistryHive.LocalMachine, gsSiteServerName, RegistryView.Registry32)
+                oRegKey = RegistryKey.OpenRemoteBaseKey(RegistryHive.LocalMachine, gsSiteServerName, RegistryView.Registry64)
+                If oRegKey Is Nothing Then
+                    oRegKey = RegistryKey.OpenRemoteBaseKey(RegistryHive.LocalMachine, gsSiteServerName, RegistryView.Registry32)
                 End If
-                Dim remoteBaseKey As RegistryKey = registryKey2
-                registryKey2 = registryKey2.OpenSubKey("Software\Ralrato\" + msProduct, False)
-                remoteBaseKey.Close()
+                Dim oBaseKey As RegistryKey = oRegKey
+                oRegKey = oRegKey.OpenSubKey("Software\Ralrato\" + msProduct, False)
+                oBaseKey.Close()
             Else
-                registryKey2 = Registry.LocalMachine.OpenSubKey("Software\Ralrato\" + msProduct, False)
+                oRegKey = Registry.LocalMachine.OpenSubKey("Software\Ralrato\" + msProduct, False)
 
             End If
-            Dim svalue2 As String = registryKey2.GetValue("Version")
-            AddLine("...Current installed Version: " + svalue2, 1)
-            moESVersionInput.Version = svalue2
+            Dim sValue As String = oRegKey.GetValue("Version")
+            AddLine("...Current installed Version: " + sValue, 1)
+            moESVersionInput.Version = sValue
             moESVersionInput.Product = msProduct
 
-            svalue2 = registryKey2.GetValue("RingCode")
-            AddLine("...Current installed Ring: " + svalue2, 1)
-            moESVersionInput.RingCode = svalue2
+            sValue = oRegKey.GetValue("RingCode")
+            AddLine("...Current installed Ring: " + sValue, 1)
+            moESVersionInput.RingCode = sValue
 
             moESVersionInfoOutput = goESInfoService.GetVersionText(moESVersionInput)
             gsText = moESVersionInfoOutput.Text
