@@ -33,7 +33,7 @@ Module WorkingCode
         GetLogFilePath()
         GetCurrentUser()
         AddIntroToLogFile()
-        msCommandLine = Command.ToString
+        msCommandLine = Command()
         AddLine("CommandLine: " + msCommandLine, 1)
         ' The switches are matched with case-sensitive Contains, and /Licensing is tested first.
         ' Anything else, /CheckNow included, runs the full check.
@@ -57,7 +57,7 @@ Module WorkingCode
             ' up to the first null is kept. If there is no null, the Substring throws and
             ' msCurrentUser stays as 50 spaces.
             msCurrentUser = New String(" ", 50)
-            Dim ReturnValue As Integer = GetUserName(msCurrentUser, 50)
+            GetUserName(msCurrentUser, 50)
             msCurrentUser = msCurrentUser.Substring(0, msCurrentUser.IndexOf(ControlChars.NullChar))
         Catch ex As Exception
             AddLine("Error Handler Triggered in GetCurrentUser", 3)
