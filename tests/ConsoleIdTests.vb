@@ -16,7 +16,7 @@ Public Class ConsoleIdTests
 
     Private Shared Function SentConsoleId() As String
         PelviVan.WorkingCode.GetLogFilePath()
-        Dim mark = New IO.FileInfo(LogFile()).Length
+        Dim mark = If(IO.File.Exists(LogFile()), New IO.FileInfo(LogFile()).Length, 0L)
         Dim key = Product("Console Product")
         key.SetValue("CompanyName", "Acme Corp")
         key.SetValue("Version", "1.0.0.0")
